@@ -1,0 +1,28 @@
+namespace Dallerex.DesktopSqlCe
+{
+    /// <summary>
+    /// A database on the device, opened at its device path through a connected pipe.
+    /// </summary>
+    public class SqlCeDatabase
+    {
+        private Pipe m_pipe;
+
+        public SqlCeDatabase(Pipe pipe, string strPath)
+        {
+            m_pipe = pipe;
+            if (!m_pipe.IsOpen)
+            {
+                throw new PipeException("Pipe not open.");
+            }
+            m_pipe.GetAnswer(SqlCeApi.DatabaseOpen(m_pipe.PipePtr, strPath), CommandCode.Reply);
+        }
+
+        public Pipe Pipe
+        {
+            get
+            {
+                return m_pipe;
+            }
+        }
+    }; // class SqlCeDatabase
+} // namespace Dallerex.DesktopSqlCe

@@ -1,0 +1,11 @@
+using System;
+
+namespace Dallerex.DesktopSqlCe
+{
+    /// <summary>
+    /// The arguments of SqlCeTableCopyEventHandler.
+    /// </summary>
+    public class SqlCeTableCopyEventArgs : EventArgs
+    {
+    }
+}
