@@ -4,8 +4,8 @@
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-examples="003_CaldeTro/example"
-tests="003_CaldeTro/tests"
+examples="002_DallerexDesktopSqlCe/example 003_CaldeTro/example"
+tests="002_DallerexDesktopSqlCe/tests 003_CaldeTro/tests"
 status=0
 for p in $examples; do dotnet build "$p" -nologo -v q || status=1; done
 passed=0; failed=0
