@@ -4,8 +4,8 @@
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
-examples="002_DallerexDesktopSqlCe/example 003_CaldeTro/example"
-tests="002_DallerexDesktopSqlCe/tests 003_CaldeTro/tests"
+examples="001_ClassLibrary1/example 002_DallerexDesktopSqlCe/example 003_CaldeTro/example"
+tests="001_ClassLibrary1/tests 002_DallerexDesktopSqlCe/tests 003_CaldeTro/tests"
 status=0
 for p in $examples; do dotnet build "$p" -nologo -v q || status=1; done
 passed=0; failed=0

@@ -243,7 +243,7 @@ Imports System.Xml.Serialization
             Try
                 NyUtgang.SeId = CType(Rader.Item("idfodid"), String)
                 If (IsDBNull(Rader.Item("dahand")) = False) And (IsDate(Rader.Item("dahand"))) Then NyUtgang.DaHaend = CType(Rader.Item("dahand"), Date)
-                If (IsNumeric(Rader.Item("kdhaendtyp "))) Then NyUtgang.KdHaendTyp = CType(Rader.Item("kdhaendtyp "), Integer)
+                If (IsNumeric(Rader.Item("kdhaendtyp"))) Then NyUtgang.KdHaendTyp = CType(Rader.Item("kdhaendtyp"), Integer)
                 If (IsNumeric(Rader.Item("kdutgh"))) Then NyUtgang.KdUtg = CType(Rader.Item("kdutgh"), Integer)
                 If (IsNumeric(Rader.Item("kdutgb1"))) Then NyUtgang.KdB1 = CType(Rader.Item("kdutgb1"), Integer)
                 If (IsNumeric(Rader.Item("kdutgb2"))) Then NyUtgang.KdB2 = CType(Rader.Item("kdutgb2"), Integer)
