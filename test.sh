@@ -1,9 +1,14 @@
 #!/usr/bin/env bash
 # Builds every part, its example and its tests, then runs the tests under Mono.
-# Prints one closing line: "N passed, N failed".
+# Starts the entreservice stand-in for 001's tests (port 8182, as their App.config says, user
+# farmer:secret) and stops it at the end. Prints one closing line: "N passed, N failed".
 set -u
 cd "$(dirname "$0")"
 export MONO_IOMAP=all
+service=$(mktemp -d)
+echo "farmer:secret" > "$service/users.txt"
+python3 stubs/entreservice/entreservice.py 8182 "$service" & service_pid=$!
+trap 'kill $service_pid; rm -rf "$service"' EXIT
 examples="001_ClassLibrary1/example 002_DallerexDesktopSqlCe/example 003_CaldeTro/example"
 tests="001_ClassLibrary1/tests 002_DallerexDesktopSqlCe/tests 003_CaldeTro/tests"
 status=0
