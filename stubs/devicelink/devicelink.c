@@ -136,6 +136,16 @@ static sqlite3_stmt *prepare(pipe_t *p, const char *sql, const char *a, const ch
     return st;
 }
 
+/* Starts the answer to a caller's SQL text and prepares its first statement. */
+static sqlite3_stmt *prepare_request(pipe_t *p, const uint16_t *sql16)
+{
+    char *sql = utf8(sql16);
+    begin(p);
+    sqlite3_stmt *st = prepare(p, sql, NULL, NULL, NULL);
+    free(sql);
+    return st;
+}
+
 void *PipeOpen(void)
 {
     struct stat s;
@@ -175,22 +185,19 @@ int DatabaseOpen(pipe_t *p, const uint16_t *path)
     begin(p);
     sqlite3_close(p->db);
     p->db = NULL;
-    if (open_file(p, path, &p->db)) { begin(p); answer(p, Reply); }
+    if (open_file(p, path, &p->db)) answer(p, Reply);
     return 1;
 }
 
 int CommandExecute(pipe_t *p, const uint16_t *sql16)
 {
     if (!p) return 0;
-    begin(p);
-    char *sql = utf8(sql16);
-    sqlite3_stmt *st = prepare(p, sql, NULL, NULL, NULL);
-    free(sql);
+    sqlite3_stmt *st = prepare_request(p, sql16);
     if (!st && p->code == SetResults) return 1;
     int before = sqlite3_total_changes(p->db), rc = SQLITE_DONE;
     while (st && (rc = sqlite3_step(st)) == SQLITE_ROW) {}
     if (rc != SQLITE_DONE) fail_db(p, p->db);
-    else { begin(p); put_i32(&p->msg, sqlite3_total_changes(p->db) - before); answer(p, Reply); }
+    else { put_i32(&p->msg, sqlite3_total_changes(p->db) - before); answer(p, Reply); }
     sqlite3_finalize(st);
     return 1;
 }
@@ -198,13 +205,9 @@ int CommandExecute(pipe_t *p, const uint16_t *sql16)
 int CommandQuery(pipe_t *p, const uint16_t *sql16)
 {
     if (!p) return 0;
-    begin(p);
-    char *sql = utf8(sql16);
-    sqlite3_stmt *st = prepare(p, sql, NULL, NULL, NULL);
-    free(sql);
+    sqlite3_stmt *st = prepare_request(p, sql16);
     if (!st) { if (p->code != SetResults) fail(p, SQLITE_MISUSE, "The command text is empty."); return 1; }
     buffer *b = &p->msg;
-    begin(p);
     int ncol = sqlite3_column_count(st), nrow = 0, rc, at;
     put_i32(b, ncol);
     for (int i = 0; i < ncol; i++) {
@@ -425,7 +428,7 @@ int RepairDatabase3(pipe_t *p, const uint16_t *source, const uint16_t *dest, int
         sqlite3_step(st);
     }
     if (sqlite3_finalize(st) != SQLITE_OK || !st) fail_db(p, db);
-    else { begin(p); answer(p, Reply); }
+    else answer(p, Reply);
     sqlite3_free(file);
     sqlite3_close(db);
     return 1;
