@@ -14,23 +14,13 @@ namespace Dallerex.DesktopSqlCe
     /// </summary>
     public class SqlCeIndexColumn
     {
-        private SqlCeIndex m_index;
         private string m_strName;
         private Collation m_collation;
 
         public SqlCeIndexColumn(SqlCeIndex index, byte[] data, int iIndex)
         {
-            m_index = index;
             m_strName = SqlCeConvert.GetString(data, iIndex + 258, 258);
             m_collation = (Collation) BitConverter.ToInt32(data, iIndex + 528);
-        }
-
-        public SqlCeIndex Index
-        {
-            get
-            {
-                return m_index;
-            }
         }
 
         public string Name

@@ -8,12 +8,10 @@ namespace Dallerex.DesktopSqlCe
     /// </summary>
     public class SqlCeRowset
     {
-        private SqlCeDatabase m_db;
         private IntPtr m_ptr;
 
         public SqlCeRowset(SqlCeDatabase db, IntPtr ptrRowset)
         {
-            m_db = db;
             m_ptr = ptrRowset;
         }
 
@@ -22,14 +20,6 @@ namespace Dallerex.DesktopSqlCe
             get
             {
                 return Marshal.ReadInt32(m_ptr);
-            }
-        }
-
-        public SqlCeDatabase Database
-        {
-            get
-            {
-                return m_db;
             }
         }
     }; // class SqlCeRowset
