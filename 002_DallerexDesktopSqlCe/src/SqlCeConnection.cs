@@ -48,6 +48,7 @@ namespace Dallerex.DesktopSqlCe
             builder.ConnectionString = m_strConnectionString;
             object path;
             builder.TryGetValue("Data source", out path);
+            path = path ?? "";
 
             m_pipe.Open();
             try

@@ -1,3 +1,5 @@
+using System.Collections.Generic;
+
 namespace Dallerex.DesktopSqlCe
 {
     /// <summary>
@@ -6,6 +8,7 @@ namespace Dallerex.DesktopSqlCe
     public class SqlCeDatabase
     {
         private Pipe m_pipe;
+        private List<SqlCeTable> m_arrLoading = new List<SqlCeTable>();
 
         public SqlCeDatabase(Pipe pipe, string strPath)
         {
@@ -22,6 +25,17 @@ namespace Dallerex.DesktopSqlCe
             get
             {
                 return m_pipe;
+            }
+        }
+
+        /// <summary>
+        /// The tables whose foreign keys are being loaded; the keys that refer to them share them.
+        /// </summary>
+        internal List<SqlCeTable> LoadingTables
+        {
+            get
+            {
+                return m_arrLoading;
             }
         }
     }; // class SqlCeDatabase

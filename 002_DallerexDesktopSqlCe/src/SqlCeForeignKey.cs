@@ -1,3 +1,5 @@
+using System;
+
 namespace Dallerex.DesktopSqlCe
 {
     /// <summary>
@@ -18,9 +20,11 @@ namespace Dallerex.DesktopSqlCe
             m_table = table;
             m_strName = SqlCeConvert.GetString(data, iIndex, 258);
 
-            // A key that refers to its own table shares that table's loaded schema.
+            // A key that refers to a table being loaded, its own included, shares that table's
+            // schema, so that keys in a cycle load each table once.
             string strRefTable = SqlCeConvert.GetString(data, iIndex + 516, 258);
-            m_refTable = strRefTable == table.Name ? table : new SqlCeTable(table.Database, strRefTable);
+            m_refTable = table.Database.LoadingTables.Find(t => string.Equals(t.Name, strRefTable, StringComparison.OrdinalIgnoreCase))
+                         ?? new SqlCeTable(table.Database, strRefTable);
         }
 
         public string Name

@@ -12,17 +12,25 @@ namespace Dallerex.DesktopSqlCe
     }
 
     /// <summary>
-    /// A table's indexes or unique constraints. Lookup by name ignores case.
+    /// A table's indexes or unique constraints. Lookup by name ignores case and compares the
+    /// current names, so a renamed index is found by its new name.
     /// </summary>
-    public class SqlCeIndexCollection : KeyedCollection<string, SqlCeIndex>
+    public class SqlCeIndexCollection : List<SqlCeIndex>
     {
-        public SqlCeIndexCollection() : base(StringComparer.OrdinalIgnoreCase)
+        /// <summary>
+        /// An unknown name throws ArgumentOutOfRangeException, as SqlCeColumnCollection does.
+        /// </summary>
+        public SqlCeIndex this[string strName]
         {
+            get
+            {
+                return this[FindIndex(index => string.Equals(index.Name, strName, StringComparison.OrdinalIgnoreCase))];
+            }
         }
 
-        protected override string GetKeyForItem(SqlCeIndex index)
+        public bool Contains(string strName)
         {
-            return index.Name;
+            return Exists(index => string.Equals(index.Name, strName, StringComparison.OrdinalIgnoreCase));
         }
     }
 

@@ -333,7 +333,15 @@ namespace Dallerex.DesktopSqlCe
 
                 LoadColumns(pm.Data, nColOffset, nColLen);
                 LoadIndexes(pm.Data, nIdxOffset, nIdxLen);
-                LoadForeignKeys(pm.Data, nFkyOffset, nFkyLen);
+                m_db.LoadingTables.Add(this);
+                try
+                {
+                    LoadForeignKeys(pm.Data, nFkyOffset, nFkyLen);
+                }
+                finally
+                {
+                    m_db.LoadingTables.Remove(this);
+                }
             }
         }
 

@@ -86,6 +86,16 @@ public class DeviceTests : IDisposable
         Assert.Equal("id", key.PKColumns[0].Name);
         Assert.Equal("herd", key.FKColumns[0].Name);
         Assert.Equal("\"name\" nvarchar(20) ", key.RefTable.CreateCommand.Split('\n')[2].TrimEnd(')'));
+
+        // A key to a bare table name refers to its primary key; keys in a cycle load each table once.
+        Execute("CREATE TABLE calves (id int NOT NULL PRIMARY KEY, mother int REFERENCES cows, father int REFERENCES bulls(id))");
+        Execute("CREATE TABLE bulls (id int NOT NULL PRIMARY KEY, calf int REFERENCES calves(id))");
+        SqlCeTable calves = LoadTable("calves");
+        Assert.Equal("id", calves.ForeignKeys[1].PKColumns[0].Name);
+        SqlCeTable bulls = calves.ForeignKeys[0].RefTable;
+        Assert.Equal("bulls", bulls.Name);
+        Assert.Same(calves, bulls.ForeignKeys[0].RefTable);
+        Assert.Equal("calf", bulls.ForeignKeys[0].FKColumns[0].Name);
     }
 
     [Fact]
@@ -96,6 +106,8 @@ public class DeviceTests : IDisposable
         cows.Indexes["ix_weight"].Name = "ix_vikt";
 
         Assert.Equal("CREATE INDEX \"ix_vikt\" ON \"kor\" (\"weight\" DESC, \"name\" ASC)", LoadTable("kor").Indexes["ix_vikt"].CreateCommand);
+        Assert.Equal("ix_vikt", cows.Indexes["IX_VIKT"].Name);
+        Assert.False(cows.Indexes.Contains("ix_weight"));
 
         SqlCeException e = Assert.Throws<SqlCeException>(() => cows.Name = "herd");
         Assert.Contains("herd", e.Message);
@@ -175,6 +187,8 @@ public class DeviceTests : IDisposable
         missing.ConnectionString = @"Data source=\none.sdf";
         Assert.Contains(@"\none.sdf", Assert.Throws<SqlCeException>(() => missing.Open()).Message);
         Assert.Equal(ConnectionState.Closed, missing.State);
+        missing.ConnectionString = "Data source=";
+        Assert.Contains("cannot be found", Assert.Throws<SqlCeException>(() => missing.Open()).Message);
 
         Environment.SetEnvironmentVariable("DESKTOPSQLCE_DEVICE", null);
         Assert.Contains("RAPI", Assert.Throws<PipeException>(() => new Pipe().Open()).Message);

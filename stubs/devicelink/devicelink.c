@@ -299,10 +299,12 @@ int GetTableSchemaInfo(pipe_t *p, const uint16_t *table16)
     }
     sqlite3_finalize(st);
 
-    /* SQLite keeps no name for a foreign key; the stand-in calls it FK_table_n. */
+    /* SQLite keeps no name for a foreign key; the stand-in calls it FK_table_n. A key to a bare
+       table name refers to its primary key, whose column SQLite leaves out. */
     offset[2] = b->len;
-    st = prepare(p, "SELECT printf('FK_%s_%d', ?1, id), ?1, \"table\", on_update, on_delete, \"to\", \"from\", seq"
-                    " FROM pragma_foreign_key_list(?1) ORDER BY id, seq", table, NULL, NULL);
+    st = prepare(p, "SELECT printf('FK_%s_%d', ?1, id), ?1, f.\"table\", on_update, on_delete,"
+                    " coalesce(f.\"to\", (SELECT name FROM pragma_table_info(f.\"table\") WHERE pk = f.seq + 1)), f.\"from\", f.seq"
+                    " FROM pragma_foreign_key_list(?1) f ORDER BY id, seq", table, NULL, NULL);
     while (st && sqlite3_step(st) == SQLITE_ROW) {
         for (int i = 0; i < 7; i++) put_field(b, st, i);
         put_i32(b, sqlite3_column_int(st, 7));
