@@ -24,13 +24,21 @@ namespace Dallerex.DesktopSqlCe
         {
             get
             {
-                return this[FindIndex(index => string.Equals(index.Name, strName, StringComparison.OrdinalIgnoreCase))];
+                return this[FindName(strName)];
             }
+        }
+
+        /// <summary>
+        /// Returns the position of the first index with this name, ignoring case, or -1.
+        /// </summary>
+        private int FindName(string strName)
+        {
+            return FindIndex(index => string.Equals(index.Name, strName, StringComparison.OrdinalIgnoreCase));
         }
 
         public bool Contains(string strName)
         {
-            return Exists(index => string.Equals(index.Name, strName, StringComparison.OrdinalIgnoreCase));
+            return (FindName(strName) != -1);
         }
     }
 
