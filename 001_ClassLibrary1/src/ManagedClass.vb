@@ -57,20 +57,20 @@ Imports System.Xml.Serialization
             Dim currentFileSubPath As String = Path.GetDirectoryName(Myfile)
 
             'Hämta data från pda
-            FetchKalvningar(PDAConn, currentFileSubPath, MyRet)
-            FetchUtgang(PDAConn, currentFileSubPath, MyRet)
-            FetchInkop(PDAConn, currentFileSubPath, MyRet)
-            FetchInsBet(PDAConn, currentFileSubPath, MyRet)
-            FetchSinSj(PDAConn, currentFileSubPath, MyRet)
-            FetchBromf(PDAConn, currentFileSubPath, MyRet)
-            FetchLsb(PDAConn, currentFileSubPath, MyRet)
-            EmptyPDATable("impkalvn", PDAConn)
-            EmptyPDATable("imputg", PDAConn)
-            EmptyPDATable("impink", PDAConn)
-            EmptyPDATable("impinsbet", PDAConn)
-            EmptyPDATable("impsinsj", PDAConn)
-            EmptyPDATable("impbrfobpl", PDAConn)
-            EmptyPDATable("implsb", PDAConn)
+            Dim KalvOK As Boolean = FetchKalvningar(PDAConn, currentFileSubPath, MyRet)
+            Dim UtgOK As Boolean = FetchUtgang(PDAConn, currentFileSubPath, MyRet)
+            Dim InkOK As Boolean = FetchInkop(PDAConn, currentFileSubPath, MyRet)
+            Dim InsBetOK As Boolean = FetchInsBet(PDAConn, currentFileSubPath, MyRet)
+            Dim SinSjOK As Boolean = FetchSinSj(PDAConn, currentFileSubPath, MyRet)
+            Dim BromfOK As Boolean = FetchBromf(PDAConn, currentFileSubPath, MyRet)
+            Dim LsbOK As Boolean = FetchLsb(PDAConn, currentFileSubPath, MyRet)
+            If KalvOK Then EmptyPDATable("impkalvn", PDAConn)
+            If UtgOK Then EmptyPDATable("imputg", PDAConn)
+            If InkOK Then EmptyPDATable("impink", PDAConn)
+            If InsBetOK Then EmptyPDATable("impinsbet", PDAConn)
+            If SinSjOK Then EmptyPDATable("impsinsj", PDAConn)
+            If BromfOK Then EmptyPDATable("impbrfobpl", PDAConn)
+            If LsbOK Then EmptyPDATable("implsb", PDAConn)
         Catch exp As Exception
             If InStr(exp.Message, "RAPI") Then
                 MyRet.Append("Handdatorn verkar inte vara ansluten!;")
@@ -97,6 +97,7 @@ Imports System.Xml.Serialization
             PDASqlCommand.ExecuteNonQuery()
             MyOK = True
         Catch exp As Exception
+            Throw
         End Try
         Return MyOK
     End Function
@@ -124,17 +125,22 @@ Imports System.Xml.Serialization
             Else
                 PDAResponse = "FEL" & exp.Message
             End If
+        Finally
+            If PDAConn.State = ConnectionState.Open Then
+                PDAConn.Close()
+            End If
         End Try
         Return PDAResponse
     End Function
 
 
-    Private Sub FetchKalvningar(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchKalvningar(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta kalvningar från handdatorn
         'skriver filen impkalvn.xml
         Dim SqlStr As String = ""
         Dim PDASqlCommand As New SqlCeCommand
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim Rader As SqlCeDataReader
         Try
             SqlStr = "select * from impkalvn"
@@ -144,6 +150,7 @@ Imports System.Xml.Serialization
             Rader = PDASqlCommand.ExecuteReader
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            Return False
         End Try
         'Hämtar namn och serienummer
         Dim Kalvningar As New ClassLibrary1.Kalvningar
@@ -165,6 +172,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -176,14 +184,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " kalvningar lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchInkop(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchInkop(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta inköp från handdatorn
         'skriver filen impink.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from impink"
@@ -211,6 +222,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -222,14 +234,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " inköpta djur lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchUtgang(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchUtgang(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta utgångshändelser från handdatorn
         'skriver filen imputg.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from imputg"
@@ -253,6 +268,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -264,14 +280,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " utgångshändelser lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchInsBet(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchInsBet(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta Insem/bet från handdatorn
         'skriver filen impinsbet.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from impinsbet"
@@ -310,6 +329,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -321,14 +341,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " ins/bethändelser lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchSinSj(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchSinSj(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta Sjukdomar/sjukdomar från handdatorn
         'skriver filen impsinsj.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from impsinsj"
@@ -348,6 +371,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -359,14 +383,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " sin/sjukhändelser lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchBromf(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchBromf(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta bromf från handdatorn
         'skriver filen impbrfobpl.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from impbrfobpl"
@@ -387,6 +414,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -398,14 +426,17 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " mätningar lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
-    Private Sub FetchLsb(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder)
+    Private Function FetchLsb(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta LSB från handdatorn
         'skriver filen implsb.xml
         Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
+        Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
         SqlStr = "select * from implsb"
@@ -434,6 +465,7 @@ Imports System.Xml.Serialization
                 RecCount += 1
             Catch exp As Exception
                 ResStr.Append("FEL" & exp.Message & ";")
+                MyOK = False
             End Try
         End While
 
@@ -445,8 +477,10 @@ Imports System.Xml.Serialization
             ResStr.Append(RecCount.ToString & " behandlingar lästa i handdatorn;")
         Catch exp As Exception
             ResStr.Append("FEL" & exp.Message & ";")
+            MyOK = False
         End Try
-    End Sub
+        Return MyOK
+    End Function
 
     Function SendData(ByVal Userid As String, ByVal PassWord As String, ByVal SendFileName As String, ByVal Outfile As String, ByVal FunkNr As Integer) As String
         'Tar fram listor över icke anmälda djur
@@ -471,11 +505,12 @@ Imports System.Xml.Serialization
         Try
             MyRetStr = MyWS.badbwebstp004(Userid, PassWord, "pcinvit.dat", "baweb.ret", InFile, FunkNr)
         Catch exp As Exception
-            MyRetStr = exp.Message
+            MyRetStr2 = exp.Message
         End Try
         Try
-            MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
+            If MyRetStr2 = "" Then MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
         Catch exp As Exception
+            MyRetStr2 = exp.Message
         End Try
         If MyRetStr2 = "" Then
             'Inga fel, leta baweb.ret
@@ -514,12 +549,13 @@ Imports System.Xml.Serialization
             'Spara ev senast filinlästa på subpath...
             SparaFil(SavePath & Outfile, MyRetStr)
         Catch exp As Exception
-            MyRetStr = exp.Message
+            MyRetStr2 = exp.Message
         End Try
         'Leta efter error...
         Try
-            MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
+            If MyRetStr2 = "" Then MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
         Catch exp As Exception
+            MyRetStr2 = exp.Message
         End Try
         If MyRetStr2 = "" And GetRetStr Then
             'Inga fel, leta senast filinlästa

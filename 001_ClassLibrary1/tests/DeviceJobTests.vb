@@ -106,6 +106,8 @@ Public Class DeviceJobTests
         Assert.Contains(";FEL", Report)
         Assert.Contains(";1 sin/sjukhändelser lästa i handdatorn;", Report)
         Assert.Equal("SE-7", ReadXml(Of ClassLibrary1.SInSjk)("impsinsj.xml").Sinlagda.Single().SeId)
+        ' The rows of a table that was not read whole stay on the device.
+        Assert.Equal(2, Count("impsinsj"))
     End Sub
 
     <Fact>
