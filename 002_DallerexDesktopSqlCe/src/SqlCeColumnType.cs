@@ -188,6 +188,7 @@ namespace Dallerex.DesktopSqlCe
 
                     case System.Data.SqlDbType.Decimal:
                         m_type = OleDbType.NUMERIC;
+                        m_nArgs = 2;
                         break;
 
                     case System.Data.SqlDbType.Float:
@@ -418,6 +419,8 @@ namespace Dallerex.DesktopSqlCe
             set
             {
                 string strType = value.ToLower();
+                m_bLong = false; // the default
+                m_bFixed = true; // the default
                 m_nArgs = 0; // the default
 
                 switch (strType)
@@ -469,6 +472,7 @@ namespace Dallerex.DesktopSqlCe
                         break;
                     case "numeric":
                         m_type = OleDbType.NUMERIC;
+                        m_nArgs = 2;
                         break;
                     case "nvarchar":
                         m_type = OleDbType.WSTR;
@@ -603,9 +607,9 @@ namespace Dallerex.DesktopSqlCe
                 
                 int n1, n2;
 
-                // Precision must be 1..38 and scale must be between 1 and the precision. Example:
-                // "numeric(10,2)" passes and "numeric(5,6)" fails.
-                if (int.TryParse(str1, out n1) && n1 <= 38 && n1 > 0 && int.TryParse(str2, out n2) && n2>0 && n2<=n1)
+                // Precision must be 1..38 and scale must be between 0 and the precision. Example:
+                // "numeric(10,2)" and "numeric(10,0)" pass and "numeric(5,6)" fails.
+                if (int.TryParse(str1, out n1) && n1 <= 38 && n1 > 0 && int.TryParse(str2, out n2) && n2>=0 && n2<=n1)
                 {
                     return true;
                 }

@@ -35,6 +35,10 @@ namespace Dallerex.DesktopSqlCe
                         throw new PipeException("Unexpected reply from device: " + pm.Code);
                     }
                 }
+                else
+                {
+                    throw new PipeException("Timeout waiting for server reply.");
+                }
             }
             else
             {

@@ -181,7 +181,7 @@ namespace Dallerex.DesktopSqlCe
             {
                 int iOffset = nOffset + SqlCeTable.RawIdxSize * i;
 
-                string strIdxName = System.Text.Encoding.Unicode.GetString(data, iOffset, 128);
+                string strIdxName = System.Text.Encoding.Unicode.GetString(data, iOffset, 258);
                 string strName = strIdxName.TrimEnd(new char[] { '\0' });
 
                 SqlCeIndex index;
@@ -254,7 +254,7 @@ namespace Dallerex.DesktopSqlCe
 
                 int iOffset = nOffset + SqlCeTable.RawFkySize * i;
 
-                strTabName = SqlCeConvert.GetString(data, iOffset, 128);
+                strTabName = SqlCeConvert.GetString(data, iOffset, 258);
 
                 SqlCeForeignKey key;
 
@@ -274,7 +274,7 @@ namespace Dallerex.DesktopSqlCe
 
                 string strRefColName;
 
-                strRefColName = SqlCeConvert.GetString(data, iOffset, 128);
+                strRefColName = SqlCeConvert.GetString(data, iOffset, 258);
 
                 // The referenced table is loaded on demand the first time it is needed. Loading it
                 // can in turn load the tables it references.
@@ -290,7 +290,7 @@ namespace Dallerex.DesktopSqlCe
 
                 string strFKColName;
 
-                strFKColName = SqlCeConvert.GetString(data, iOffset, 128);
+                strFKColName = SqlCeConvert.GetString(data, iOffset, 258);
                 key.FKColumns.Add(key.Table.Columns[strFKColName]);
             }
         }

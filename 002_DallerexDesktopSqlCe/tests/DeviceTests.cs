@@ -212,12 +212,21 @@ public class DeviceTests : IDisposable
         Assert.Equal(SqlDbType.NChar, new SqlCeColumnType(OleDbType.WSTR, true, false).SqlDbType);
         Assert.Throws<ArgumentOutOfRangeException>(() => type.SqlDbType = SqlDbType.Text);
         Assert.Throws<ArgumentOutOfRangeException>(() => type.SqlTypeName = "nvarchar(50)");
+        // Nothing carries over from the type before, and numeric takes precision and scale.
+        type.SqlTypeName = "ntext";
+        type.SqlTypeName = "nchar";
+        Assert.Equal(SqlDbType.NChar, type.SqlDbType);
+        type.SqlDbType = SqlDbType.Decimal;
+        Assert.Equal(2, type.NumArgs);
+        type.SqlTypeName = "numeric";
+        Assert.Equal(2, type.NumArgs);
 
         Assert.True(SqlCeColumnType.IsValidSqlTypeName("NVarChar (4000)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("nvarchar(4001)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("nchar(0)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("binary)16("));
         Assert.True(SqlCeColumnType.IsValidSqlTypeName("numeric(38,38)"));
+        Assert.True(SqlCeColumnType.IsValidSqlTypeName("numeric(10,0)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("numeric(5,6)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("numeric(10)"));
         Assert.False(SqlCeColumnType.IsValidSqlTypeName("int(4)"));
