@@ -27,8 +27,7 @@ namespace Dallerex.DesktopSqlCe
 
                     if (pm.Code == CommandCode.SetResults)
                     {
-                        SqlCeException exc = new SqlCeException(pm);
-                        throw exc;
+                        throw new SqlCeException(pm);
                     }
                     else if (pm.Code != CommandCode.Reply)
                     {

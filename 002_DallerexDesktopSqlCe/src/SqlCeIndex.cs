@@ -32,7 +32,7 @@ namespace Dallerex.DesktopSqlCe
             // The name is read from the first 258 bytes (129 UTF-16 units) and padded with
             // NULs, which are trimmed below.
             m_strName = Encoding.Unicode.GetString(data, iOffset, 258);
-            // The name and column name fields take 258 UTF-16 units (516 bytes), so the three
+            // The name and column name fields take 258 bytes each, 516 in all, so the three
             // Int32 flags sit at +516, +520 and +524 from the record start.
             iOffset += 258 * 2;
             m_strName = m_strName.TrimEnd(new char[] { '\0' });

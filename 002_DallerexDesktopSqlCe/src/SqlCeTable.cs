@@ -181,8 +181,7 @@ namespace Dallerex.DesktopSqlCe
             {
                 int iOffset = nOffset + SqlCeTable.RawIdxSize * i;
 
-                string strIdxName = System.Text.Encoding.Unicode.GetString(data, iOffset, 258);
-                string strName = strIdxName.TrimEnd(new char[] { '\0' });
+                string strName = System.Text.Encoding.Unicode.GetString(data, iOffset, 258).TrimEnd(new char[] { '\0' });
 
                 SqlCeIndex index;
 
@@ -217,7 +216,7 @@ namespace Dallerex.DesktopSqlCe
                     }
                 }
 
-                // First 258 shorts make the index name
+                // First 258 bytes make the index name
                 // A member in SqlCeIndex already loaded this
                 // We just need the index column data
 
@@ -250,17 +249,15 @@ namespace Dallerex.DesktopSqlCe
 
             for (int i = 0; i < nCount; i++)
             {
-                string strTabName;
-
                 int iOffset = nOffset + SqlCeTable.RawFkySize * i;
 
-                strTabName = SqlCeConvert.GetString(data, iOffset, 258);
+                string strKeyName = SqlCeConvert.GetString(data, iOffset, 258);
 
                 SqlCeForeignKey key;
 
-                if (m_arrForKey.Contains(strTabName))
+                if (m_arrForKey.Contains(strKeyName))
                 {
-                    key = m_arrForKey[strTabName];
+                    key = m_arrForKey[strKeyName];
                 }
                 else
                 {
@@ -319,24 +316,24 @@ namespace Dallerex.DesktopSqlCe
 
                 // The header holds six Int32 values (24 bytes) describing the column, index and
                 // foreign-key sections.
+                int nColumns = pm.ReadInt32();
                 int nColOffset = pm.ReadInt32();
-                int nColLen = pm.ReadInt32();
+                int nIndexes = pm.ReadInt32();
                 int nIdxOffset = pm.ReadInt32();
-                int nIdxLen = pm.ReadInt32();
+                int nForeignKeys = pm.ReadInt32();
                 int nFkyOffset = pm.ReadInt32();
-                int nFkyLen = pm.ReadInt32();
 
                 if (pm.Length <= 24)
                 {
                     throw new ApplicationException("Invalid SchemaTableInfo structure size.");
                 }
 
-                LoadColumns(pm.Data, nColOffset, nColLen);
-                LoadIndexes(pm.Data, nIdxOffset, nIdxLen);
+                LoadColumns(pm.Data, nColumns, nColOffset);
+                LoadIndexes(pm.Data, nIndexes, nIdxOffset);
                 m_db.LoadingTables.Add(this);
                 try
                 {
-                    LoadForeignKeys(pm.Data, nFkyOffset, nFkyLen);
+                    LoadForeignKeys(pm.Data, nForeignKeys, nFkyOffset);
                 }
                 finally
                 {
