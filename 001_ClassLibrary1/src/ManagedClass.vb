@@ -10,12 +10,9 @@ Imports System.Xml.Serialization
         Dim name As String = "Lars Exempelsson"
         Dim company As String = "YOUR-LICENSE-KEY"
         Dim license As License = New License(name, company)
-        Dim PDAConnStr As Object = "Data source=" & MyPath
         Dim PDAConn As New SqlCeConnection
         PDAConn.License = license
-        PDAConn.ConnectionString = CType(PDAConnStr, String)
-        PDAConn.License = license
-        PDAConn.ConnectionString = CType(PDAConnStr, String)
+        PDAConn.ConnectionString = "Data source=" & MyPath
         Dim EndOfFile As Boolean
         Dim Readline As String
         Dim PDASqlCommand As New SqlCeCommand
@@ -108,10 +105,9 @@ Imports System.Xml.Serialization
         Dim name As String = "Lars Exempelsson"
         Dim company As String = "YOUR-LICENSE-KEY"
         Dim license As License = New License(name, company)
-        Dim PDAConnStr As Object = "Data source=" & MyPath
         Dim PDAConn As New SqlCeConnection
         PDAConn.License = license
-        PDAConn.ConnectionString = CType(PDAConnStr, String)
+        PDAConn.ConnectionString = "Data source=" & MyPath
         Try
             PDAConn.Open()
             If PDAConn.State = ConnectionState.Open Then
@@ -137,15 +133,13 @@ Imports System.Xml.Serialization
     Private Function FetchKalvningar(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta kalvningar från handdatorn
         'skriver filen impkalvn.xml
-        Dim SqlStr As String = ""
         Dim PDASqlCommand As New SqlCeCommand
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim Rader As SqlCeDataReader
         Try
-            SqlStr = "select * from impkalvn"
             PDASqlCommand.Connection = PDAConn
-            PDASqlCommand.CommandText = SqlStr
+            PDASqlCommand.CommandText = "select * from impkalvn"
             PDASqlCommand.CommandType = CommandType.Text
             Rader = PDASqlCommand.ExecuteReader
         Catch exp As Exception
@@ -192,14 +186,12 @@ Imports System.Xml.Serialization
     Private Function FetchInkop(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta inköp från handdatorn
         'skriver filen impink.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from impink"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from impink"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim Inkoptade As New ClassLibrary1.Inkop
@@ -242,14 +234,12 @@ Imports System.Xml.Serialization
     Private Function FetchUtgang(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta utgångshändelser från handdatorn
         'skriver filen imputg.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from imputg"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from imputg"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim Utgangna As New ClassLibrary1.Utgang
@@ -288,14 +278,12 @@ Imports System.Xml.Serialization
     Private Function FetchInsBet(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta Insem/bet från handdatorn
         'skriver filen impinsbet.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from impinsbet"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from impinsbet"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim Seminerades As New InsBet
@@ -349,14 +337,12 @@ Imports System.Xml.Serialization
     Private Function FetchSinSj(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta Sjukdomar/sjukdomar från handdatorn
         'skriver filen impsinsj.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from impsinsj"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from impsinsj"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim Sinlagda As New SInSjk
@@ -391,14 +377,12 @@ Imports System.Xml.Serialization
     Private Function FetchBromf(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta bromf från handdatorn
         'skriver filen impbrfobpl.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from impbrfobpl"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from impbrfobpl"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim Bromfanda As New MeasuredCows
@@ -434,14 +418,12 @@ Imports System.Xml.Serialization
     Private Function FetchLsb(ByRef PDAConn As SqlCeConnection, ByVal Mypath As String, ByVal ResStr As StringBuilder) As Boolean
         'Hämta LSB från handdatorn
         'skriver filen implsb.xml
-        Dim SqlStr As String = ""
         Dim RecCount As Integer = 0
         Dim MyOK As Boolean = True
         Dim PDASqlCommand As New SqlCeCommand
 
-        SqlStr = "select * from implsb"
         PDASqlCommand.Connection = PDAConn
-        PDASqlCommand.CommandText = SqlStr
+        PDASqlCommand.CommandText = "select * from implsb"
         PDASqlCommand.CommandType = CommandType.Text
         Dim Rader As SqlCeDataReader = PDASqlCommand.ExecuteReader
         Dim LsbKor As New TreatedCows
@@ -486,9 +468,8 @@ Imports System.Xml.Serialization
         'Tar fram listor över icke anmälda djur
         Dim MyWS As New ClassLibrary1.se.ralvitra.dataservice.entreservice
         Dim MyRetStr As String = ""
-        Dim MyRetStr2 As String = ""
+        Dim MyErrStr As String = ""
         Dim InFile As String = ""
-        Dim Infilellers As String = ""
         Dim FilePath As String = System.IO.Path.GetDirectoryName(SendFileName) & "\"
         'Ta bort ev gammal ret- och err-fil
         Try
@@ -496,8 +477,6 @@ Imports System.Xml.Serialization
             System.IO.File.Delete(FilePath & "baweb.err")
         Catch exp As Exception
         End Try
-        'Filnamn att spara på växbox
-        Infilellers = System.IO.Path.GetFileName(SendFileName)
         Dim MyReader As New System.IO.StreamReader(SendFileName)
         InFile = MyReader.ReadToEnd
         MyReader.Close()
@@ -505,14 +484,14 @@ Imports System.Xml.Serialization
         Try
             MyRetStr = MyWS.badbwebstp004(Userid, PassWord, "pcinvit.dat", "baweb.ret", InFile, FunkNr)
         Catch exp As Exception
-            MyRetStr2 = exp.Message
+            MyErrStr = exp.Message
         End Try
         Try
-            If MyRetStr2 = "" Then MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
+            If MyErrStr = "" Then MyErrStr = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
         Catch exp As Exception
-            MyRetStr2 = exp.Message
+            MyErrStr = exp.Message
         End Try
-        If MyRetStr2 = "" Then
+        If MyErrStr = "" Then
             'Inga fel, leta baweb.ret
             Try
                 MyRetStr = MyWS.GetBawebRet(Userid, PassWord)
@@ -523,8 +502,8 @@ Imports System.Xml.Serialization
             Return MyRetStr
         Else
             'Fel returneras, leta baweb.err 
-            SparaFil(FilePath & "baweb.err", MyRetStr2)
-            Return (MyRetStr2)
+            SparaFil(FilePath & "baweb.err", MyErrStr)
+            Return (MyErrStr)
         End If
 
     End Function
@@ -536,7 +515,7 @@ Imports System.Xml.Serialization
         'Kör uthämtningar med vxbox-tjänster
         Dim MyWS As New ClassLibrary1.se.ralvitra.dataservice.entreservice
         Dim MyRetStr As String = ""
-        Dim MyRetStr2 As String = ""
+        Dim MyErrStr As String = ""
         'Ta bort ev gammal ret- och err-fil
         Try
             System.IO.File.Delete(SavePath & "baweb.ret")
@@ -549,15 +528,15 @@ Imports System.Xml.Serialization
             'Spara ev senast filinlästa på subpath...
             SparaFil(SavePath & Outfile, MyRetStr)
         Catch exp As Exception
-            MyRetStr2 = exp.Message
+            MyErrStr = exp.Message
         End Try
         'Leta efter error...
         Try
-            If MyRetStr2 = "" Then MyRetStr2 = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
+            If MyErrStr = "" Then MyErrStr = FixWSMessage(MyWS.GetBawebErr(Userid, PassWord))
         Catch exp As Exception
-            MyRetStr2 = exp.Message
+            MyErrStr = exp.Message
         End Try
-        If MyRetStr2 = "" And GetRetStr Then
+        If MyErrStr = "" And GetRetStr Then
             'Inga fel, leta senast filinlästa
             Try
                 MyRetStr = MyWS.GetBawebRet(Userid, PassWord)
@@ -569,8 +548,8 @@ Imports System.Xml.Serialization
             Return MyRetStr
         Else
             'Fel returneras, leta baweb.err 
-            SparaFil(SavePath & "baweb.err", MyRetStr2)
-            Return (MyRetStr2)
+            SparaFil(SavePath & "baweb.err", MyErrStr)
+            Return (MyErrStr)
         End If
     End Function
 
